@@ -82,12 +82,11 @@ Public Class DataSet25Tests
             Dim seen As New List(Of String)
             Dim rows As New List(Of Object)
             For Each kind In {"Changing", "Changed", "Deleting", "Deleted"}
-                Dim k = kind
                 Dim record As Action(Of Object, Object) = Sub(sender, e)
-                                                              seen.Add(k & " " & e.Action.ToString())
+                                                              seen.Add(kind & " " & e.Action.ToString())
                                                               rows.Add(e.Row)
                                                           End Sub
-                Dim evt = table.GetType().GetEvent(table.TableName & "Row" & k)
+                Dim evt = table.GetType().GetEvent(table.TableName & "Row" & kind)
                 evt.AddEventHandler(table, [Delegate].CreateDelegate(evt.EventHandlerType, record.Target, record.Method))
             Next
             Dim row = table.Rows.Add()
