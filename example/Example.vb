@@ -21,10 +21,10 @@ Module Example
         entrega = ds.T_Entregas.FindByNo_Entrega(entrega.No_Entrega)
         Console.WriteLine("Entrega {0}: {1} de {2}, el {3}", entrega.No_Entrega, entrega.Nombre_del_Libro, entrega.Nombre_del_Alumno, entrega.Fecha_de_Entrega)
 
-        ds.WriteXml(args(0), Global.System.Data.XmlWriteMode.WriteSchema)
+        ds.WriteXml(args(0), XmlWriteMode.WriteSchema)
         Dim loaded As DataSet25 = New DataSet25()
         loaded.ReadXml(args(0))
-        For Each table As Global.System.Data.DataTable In loaded.Tables
+        For Each table As DataTable In loaded.Tables
             Console.WriteLine("{0}: {1} fila(s)", table.TableName, table.Rows.Count)
         Next
     End Sub
